@@ -15,6 +15,15 @@ Module Module1
     ''' modRegistry uses.
     ''' </summary>
     Dim RegKey As String
+
+    Public Sub Main()
+        ReDim SetData.StdDust_mg(6)
+        Load_Registry()
+        LoadData()
+        Application.Run(FrmCal_Dust.DefInstance)
+        SaveData()
+    End Sub
+
     '******************************************************************************************************************
     ' レジストリからデータの読込みを行う
     '******************************************************************************************************************
