@@ -674,7 +674,7 @@ Public Class FrmCal_Dust
                 DispMessage_Finish_FileSave()
             Case 1
                 DispMessage_Error_FileSave()
-            Case 2
+            Case 9
                 DispMessage_Cancel_FileSave()
         End Select
     End Sub
@@ -1360,7 +1360,7 @@ Public Class FrmCal_Dust
     '補足説明
     ' 　なし
     '**********************************************************************************
-    Private Sub CboOperatorName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub CboOperatorName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CboOperatorName.KeyDown
         If e.KeyCode = Keys.Return Then
             '作業者名を追加
             OperatorName_Add(CboOperatorName.Text)
@@ -1379,7 +1379,7 @@ Public Class FrmCal_Dust
     '補足説明
     ' 　なし
     '**********************************************************************************
-    Private Sub CboOperatorName_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub CboOperatorName_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CboOperatorName.Validating
         '作業者名を追加
         OperatorName_Add(CboOperatorName.Text)
     End Sub
