@@ -197,6 +197,8 @@ Public Class FrmCal_Dust
             ' mg is an Integer, so the µg value is rounded to a whole number.
             mg = SetData.StdDust_mg(Index) * 1000.0!
             LblStdDust(Index).Text = mg.ToString("0")
+            Dust_Std_mg(Index) = SetData.StdDust_mg(Index)
+            Dust_Std_ug(Index) = mg
         Next
         For Index = (Y + 1) To 6
             TxtStdDust(Index).Text = ""

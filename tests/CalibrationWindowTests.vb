@@ -59,14 +59,19 @@ Public Class CalibrationWindowTests
     End Sub
 
     <Fact>
-    Public Sub CalculateFitsTheStraightLine()
+    Public Sub CalculateFitsTheStraightLineAndKeepsTheStoredReferences()
+        SaveSetting("PS_DSP", "SYSTEM", "StdDust2", "0.5")
+
         Run(Sub(form)
-                EnterStraightLine(form, "20", "270")
+                Click(form.LblMeasureDustTitle)
+                TypeInto(form, "TxtDust_1", "20")
+                TypeInto(form, "TxtDust_2", "270")
                 form.BtnCal.PerformClick()
 
                 Assert.Contains("a1,2" & vbCrLf & "b1,-40" & vbCrLf & "D1,1000μg/㎥", form.TxtDustCoefs.Text)
                 Assert.True(form.BtnFileSave.Enabled AndAlso form.BtnSet.Enabled AndAlso form.BtnOK.Enabled)
             End Sub)
+        Assert.Equal("0.5", GetSetting("PS_DSP", "SYSTEM", "StdDust2"))
         Assert.Empty(Messages.Skip(2))
     End Sub
 
