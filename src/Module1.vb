@@ -16,6 +16,7 @@ Module Module1
     ''' </summary>
     Dim RegKey As String
 
+    ' 起動：設定を読込み、粉塵校正画面を閉じるまで表示して、終了時に保存する
     Public Sub Main()
         ReDim SetData.StdDust_mg(6)
         Load_Registry()

@@ -57,19 +57,20 @@ Friend Module TestProgram
                 Return
             End If
         Next
-        dialog = Hidden_(Of Form)(Window.DlgFileSave, "form")
+        dialog = SaveDialogPart(Of Form)("form")
         If dialog IsNot Nothing AndAlso dialog.Visible Then
             If SavePath Is Nothing Then
-                Hidden_(Of Button)(Window.DlgFileSave, "cancelButton").PerformClick()
+                SaveDialogPart(Of Button)("cancelButton").PerformClick()
             Else
-                Hidden_(Of ComboBox)(Window.DlgFileSave, "fileNameComboBox").Text = SavePath
-                Hidden_(Of Button)(Window.DlgFileSave, "openSaveButton").PerformClick()
+                SaveDialogPart(Of ComboBox)("fileNameComboBox").Text = SavePath
+                SaveDialogPart(Of Button)("openSaveButton").PerformClick()
             End If
         End If
     End Sub
 
-    Private Function Hidden_(Of T)(ByVal owner As Object, ByVal name As String) As T
-        Return CType(GetType(FileDialog).GetField(name, Hidden).GetValue(owner), T)
+    ' A part of Mono's own save dialog window.
+    Private Function SaveDialogPart(Of T)(ByVal name As String) As T
+        Return CType(GetType(FileDialog).GetField(name, Hidden).GetValue(Window.DlgFileSave), T)
     End Function
 
     ' A click on a control that has no PerformClick, such as a label.
