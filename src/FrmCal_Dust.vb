@@ -805,7 +805,7 @@ Public Class FrmCal_Dust
                                 Exit Do
                             End If
                     End Select
-                Loop Until res = EnumCOMM_RESPONSE.COMM_RES_OK
+                Loop Until res <> EnumCOMM_RESPONSE.COMM_RES_TIMEOUT
 
                 ' After the retries run out, the result is reported as a failure (0) rather than a
                 ' success (1).
@@ -814,7 +814,11 @@ Public Class FrmCal_Dust
                 End If
                 DispMessage_Finish_DustCoefsSet(rtn)
 
-                MyDispMessage(EnumMSGID.MSGID_FINISH_DUST_COEFS)
+                If rtn = 1 Then
+                    MyDispMessage(EnumMSGID.MSGID_FINISH_DUST_COEFS)
+                Else
+                    MyDispMessage(EnumMSGID.MSGID_ERROR_DUST_COEFS)
+                End If
             End If
         End If
 

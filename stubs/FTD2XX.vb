@@ -3,8 +3,9 @@
 ''' for running the program where neither can be had. Only the calls that UsbModule and ClsUsb
 ''' make are here, with the driver's result values. The sensor's readings are taken in turn
 ''' from the environment variable FTD2XX_DUST (whole µg/m³, comma-separated, starting over at
-''' the end); while it is unset no device is attached. Each frame received and each reply is
-''' printed to standard output.
+''' the end); while it is unset no device is attached. While FTD2XX_EEPROM_ERROR is set, the
+''' sensor answers each coefficient write with an EEPROM error. Each frame received and each
+''' reply is printed to standard output.
 ''' </summary>
 Module FTD2XX
     Public Enum FT_RESULT_t
@@ -129,7 +130,7 @@ Module FTD2XX
     End Function
 
     ' Frame: STX, the text, two BCC characters that bring the text's bytes to 0 mod 256, ETX.
-    ' The reply's digit after STX: 0 done, 1 a frame the sensor cannot take.
+    ' The reply's digit after STX: 0 done, 1 a frame the sensor cannot take, 2 an EEPROM error.
     Private Function Answer(ByVal frame As String) As String
         Dim text As String
         Dim reply As String = "1"
@@ -145,7 +146,7 @@ Module FTD2XX
                     reply = "0," & CInt(readings(ReadingIndex Mod readings.Length)).ToString("0000")
                     ReadingIndex += 1
                 Case "WDC"
-                    reply = "0"
+                    reply = If(Environ("FTD2XX_EEPROM_ERROR") <> "", "2", "0")
             End Select
         End If
         reply = Chr(2) & reply & Bcc(reply) & Chr(3)

@@ -3,14 +3,6 @@ Public Class CalibrationWindowTests
         ClearSettings()
     End Sub
 
-    ' References 0 and 0.5 mg, measured 20 and 270 typed in, as in the straight-line example.
-    Private Sub EnterStraightLine(ByVal form As FrmCal_Dust, ByVal measured1 As String, ByVal measured2 As String)
-        TypeInto(form, "TxtStdDust_2", "0.5")
-        Click(form.LblMeasureDustTitle)
-        TypeInto(form, "TxtDust_1", measured1)
-        TypeInto(form, "TxtDust_2", measured2)
-    End Sub
-
     <Fact>
     Public Sub LineTypeEnablesItsRowsAndIsKeptForTheNextStart()
         Dim enabled As String = ""

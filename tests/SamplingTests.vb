@@ -14,6 +14,7 @@ Public Class SamplingTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Console.SetOut(Output)
         Environment.SetEnvironmentVariable("FTD2XX_DUST", Nothing)
+        Environment.SetEnvironmentVariable("FTD2XX_EEPROM_ERROR", Nothing)
     End Sub
 
     ' Calls back every 100 ms while the steps run, as a person watching the window.
@@ -87,10 +88,7 @@ Public Class SamplingTests
     <Fact>
     Public Sub SetWritesTheCoefficientsToTheSensor()
         Run(Sub(form)
-                TypeInto(form, "TxtStdDust_2", "0.5")
-                Click(form.LblMeasureDustTitle)
-                TypeInto(form, "TxtDust_1", "20")
-                TypeInto(form, "TxtDust_2", "270")
+                EnterStraightLine(form, "20", "270")
                 form.BtnCal.PerformClick()
                 form.BtnSet.PerformClick()
                 Environment.SetEnvironmentVariable("FTD2XX_DUST", Nothing)
@@ -99,5 +97,26 @@ Public Class SamplingTests
 
         Assert.Contains("FTD2XX < <STX>WDC,0,2.0000,-40.0000,1000,0.0000,0.0000,0,0.0000,0.0000,0,0.0000,0.0000,0,0.0000,0.0000,0", Sensor.ToString())
         Assert.Equal({"粉塵補正係数をセンサーに設定しました。", "USBデバイスが見つかりません。" & vbCrLf & "センサーの接続を確認して下さい。"}, Messages.Skip(2))
+    End Sub
+
+    <Fact>
+    Public Sub SetReportsASensorThatCannotStoreTheCoefficients()
+        Dim ticks As Integer
+        Environment.SetEnvironmentVariable("FTD2XX_EEPROM_ERROR", "1")
+
+        Run(Sub(form)
+                EnterStraightLine(form, "20", "270")
+                form.BtnCal.PerformClick()
+                ' Should the write be sent again and again, the sensor recovers after a second.
+                Using Watch(Sub()
+                                ticks += 1
+                                If ticks = 10 Then Environment.SetEnvironmentVariable("FTD2XX_EEPROM_ERROR", Nothing)
+                            End Sub)
+                    form.BtnSet.PerformClick()
+                End Using
+            End Sub)
+
+        Assert.Equal(1, Sensor.ToString().Split({"FTD2XX < <STX>WDC"}, StringSplitOptions.None).Length - 1)
+        Assert.Equal({"粉塵補正係数の設定に失敗しました。"}, Messages.Skip(2))
     End Sub
 End Class

@@ -92,6 +92,14 @@ Friend Module TestProgram
         GetType(Control).GetMethod("WndProc", Hidden).Invoke(target, {key})
     End Sub
 
+    ' References 0 and 0.5 mg, measured 20 and 270 typed in, as in the straight-line example.
+    Sub EnterStraightLine(ByVal form As FrmCal_Dust, ByVal measured1 As String, ByVal measured2 As String)
+        TypeInto(form, "TxtStdDust_2", "0.5")
+        Click(form.LblMeasureDustTitle)
+        TypeInto(form, "TxtDust_1", measured1)
+        TypeInto(form, "TxtDust_2", measured2)
+    End Sub
+
     Function Find(Of T As Control)(ByVal form As FrmCal_Dust, ByVal name As String) As T
         Return CType(form.Controls.Find(name, True).Single(), T)
     End Function
