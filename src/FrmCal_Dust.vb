@@ -188,8 +188,8 @@ Public Class FrmCal_Dust
 
         UdSampleTime.Value = SetData.Dust_SampleTime
 
-        ' Only the active points get their stored reference. The label shows it in µg, so 0.250 mg
-        ' shows as 250.
+        ' Only the active points show their stored reference, but all six are kept, as Calculate
+        ' saves all six. The label shows it in µg, so 0.250 mg shows as 250.
         Y = CboDustType.SelectedIndex + 2
         For Index = 1 To Y
             TxtStdDust(Index).Text = SetData.StdDust_mg(Index).ToString("0.000")
@@ -203,6 +203,8 @@ Public Class FrmCal_Dust
         For Index = (Y + 1) To 6
             TxtStdDust(Index).Text = ""
             LblStdDust(Index).Text = ""
+            Dust_Std_mg(Index) = SetData.StdDust_mg(Index)
+            Dust_Std_ug(Index) = SetData.StdDust_mg(Index) * 1000.0!
         Next
 
     End Sub
@@ -575,8 +577,8 @@ Public Class FrmCal_Dust
         ' to the result.
         Dust_Sub = CSng(LblStdDust(1).Text)
         For Point = 2 To Total
-            If Dust_Sub < CInt(LblStdDust(Point).Text) Then
-                Dust_Sub = LblStdDust(Point).Text
+            If Dust_Sub < Dust_Std_ug(Point) Then
+                Dust_Sub = Dust_Std_ug(Point)
             Else
                 'カスタマイズ処理に追加
                 DispMessage_Error_MultiPoint_StdDust_Setting()

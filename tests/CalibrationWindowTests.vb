@@ -53,6 +53,7 @@ Public Class CalibrationWindowTests
     <Fact>
     Public Sub CalculateFitsTheStraightLineAndKeepsTheStoredReferences()
         SaveSetting("PS_DSP", "SYSTEM", "StdDust2", "0.5")
+        SaveSetting("PS_DSP", "SYSTEM", "StdDust3", "1")
 
         Run(Sub(form)
                 Click(form.LblMeasureDustTitle)
@@ -64,6 +65,7 @@ Public Class CalibrationWindowTests
                 Assert.True(form.BtnFileSave.Enabled AndAlso form.BtnSet.Enabled AndAlso form.BtnOK.Enabled)
             End Sub)
         Assert.Equal("0.5", GetSetting("PS_DSP", "SYSTEM", "StdDust2"))
+        Assert.Equal("1", GetSetting("PS_DSP", "SYSTEM", "StdDust3"))
         Assert.Empty(Messages.Skip(2))
     End Sub
 
@@ -91,11 +93,16 @@ Public Class CalibrationWindowTests
                 form.BtnCal.PerformClick()
                 TypeInto(form, "TxtDust_2", "270")
                 form.BtnCal.PerformClick()
+                ' The point that a wider line type adds has no reference shown yet.
+                TypeInto(form, "TxtStdDust_2", "0.5")
+                form.CboDustType.SelectedIndex = 1
+                TypeInto(form, "TxtDust_3", "770")
+                form.BtnCal.PerformClick()
 
                 Assert.Equal("", form.TxtDustCoefs.Text)
                 Assert.False(form.BtnSet.Enabled)
             End Sub)
-        Assert.Equal({"サンプリングしていないポイントがあります。", "基準粉塵はポイント1から順に大きな値を設定して下さい。"}, Messages.Skip(2))
+        Assert.Equal({"サンプリングしていないポイントがあります。", "基準粉塵はポイント1から順に大きな値を設定して下さい。", "基準粉塵はポイント1から順に大きな値を設定して下さい。"}, Messages.Skip(2))
     End Sub
 
     <Fact>
