@@ -81,14 +81,14 @@ Module modLogDataFile
             ' their loaded values.
             StrBuffer = System.IO.File.ReadAllLines(FileName, System.Text.Encoding.GetEncoding("Shift-JIS"))
 
-            StrBuffer(0).Replace("""", "")
+            StrBuffer(0) = StrBuffer(0).Replace("""", "")
 
-            ' The first line must be exactly PS_DSP. Files from Save_CSVData lack this line, so
-            ' they are rejected here.
+            ' The first line, without its quotes, must be exactly PS_DSP. Files from Save_CSVData
+            ' lack this line, so they are rejected here.
             If StrBuffer(0) = Head Then
 
                 For i = 1 To UBound(StrBuffer)
-                    StrBuffer(i).Replace("""", "")
+                    StrBuffer(i) = StrBuffer(i).Replace("""", "")
                     StrLine = StrBuffer(i).Split(",")
                     '-------------------------------------
                     Select Case StrLine(0)
