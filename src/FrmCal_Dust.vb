@@ -74,14 +74,14 @@ Public Class FrmCal_Dust
     ' 　システム変数使用せず
     '**********************************************************************************
     Private Sub FrmCal_Dust_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim Y As Integer
+        Dim Total As Integer
         Dim lblPointNo_Size As New System.Drawing.Size(47, 19)
         Dim lblDustStd_Size As New System.Drawing.Size(72, 19)
         Dim lblDustAve_Size As New System.Drawing.Size(60, 19)
         Dim PointTop As Integer
         Dim PointInterval As Integer
         Dim Index As Integer
-        Dim mg As Integer
+        Dim ug As Integer
 
         Make_cboDustType_List()
 
@@ -190,17 +190,17 @@ Public Class FrmCal_Dust
 
         ' Only the active points show their stored reference, but all six are kept, as Calculate
         ' saves all six. The label shows it in µg, so 0.250 mg shows as 250.
-        Y = CboDustType.SelectedIndex + 2
-        For Index = 1 To Y
+        Total = CboDustType.SelectedIndex + 2
+        For Index = 1 To Total
             TxtStdDust(Index).Text = SetData.StdDust_mg(Index).ToString("0.000")
 
-            ' mg is an Integer, so the µg value is rounded to a whole number.
-            mg = SetData.StdDust_mg(Index) * 1000.0!
-            LblStdDust(Index).Text = mg.ToString("0")
+            ' ug is an Integer, so the µg value is rounded to a whole number.
+            ug = SetData.StdDust_mg(Index) * 1000.0!
+            LblStdDust(Index).Text = ug.ToString("0")
             Dust_Std_mg(Index) = SetData.StdDust_mg(Index)
-            Dust_Std_ug(Index) = mg
+            Dust_Std_ug(Index) = ug
         Next
-        For Index = (Y + 1) To 6
+        For Index = (Total + 1) To 6
             TxtStdDust(Index).Text = ""
             LblStdDust(Index).Text = ""
             Dust_Std_mg(Index) = SetData.StdDust_mg(Index)
@@ -329,20 +329,20 @@ Public Class FrmCal_Dust
     ' 粉塵測定
     Private Sub LblMeasureDustTitle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LblMeasureDustTitle.Click
         Dim Index As Integer
-        Dim Y As Integer
+        Dim Total As Integer
 
         ' The flag keeps manual entry open when the line type is changed later.
         Dust_EditEnable = True
 
-        Y = CboDustType.SelectedIndex + 2
+        Total = CboDustType.SelectedIndex + 2
 
 
-        For Index = 1 To Y
+        For Index = 1 To Total
             TxtDust(Index).ReadOnly = False
             TxtDust(Index).TabStop = True
         Next
 
-        For Index = (Y + 1) To 6
+        For Index = (Total + 1) To 6
             TxtDust(Index).ReadOnly = True
             TxtDust(Index).TabStop = False
         Next
@@ -362,7 +362,7 @@ Public Class FrmCal_Dust
     '**********************************************************************************
     Private Sub CboDustType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CboDustType.SelectedIndexChanged
         Dim i As Integer
-        Dim j As Integer
+        Dim Total As Integer
 
         ' Changes raised before load has set the flag are ignored.
         If myFormLoadFlag = False Then
@@ -372,10 +372,10 @@ Public Class FrmCal_Dust
         SetData.DustType = CboDustType.SelectedIndex
         Reg_Save_DustType()
 
-        j = SetData.DustType + 2
+        Total = SetData.DustType + 2
 
         'パラメータ変更ﾎﾞﾀﾝ使用可能
-        For i = 1 To j
+        For i = 1 To Total
             LblPointNo(i).Enabled = True
 
             TxtStdDust(i).Enabled = True
@@ -392,7 +392,7 @@ Public Class FrmCal_Dust
         Next
 
         'パラメータ変更ﾎﾞﾀﾝ使用制限
-        For i = j + 1 To 6
+        For i = Total + 1 To 6
             LblPointNo(i).BackColor = SystemColors.Control
             LblPointNo(i).Enabled = False
 
@@ -536,8 +536,8 @@ Public Class FrmCal_Dust
     ' 　なし
     '**********************************************************************************
     Private Sub BtnCal_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnCal.Click
-        Dim Dust_Sub As Integer
-        Dim Dust_Mul As Integer
+        Dim Dust_Std_Prev As Integer
+        Dim Dust_Ave_Diff As Integer
         Dim Total As Integer
         Dim Point As Integer
 
@@ -575,10 +575,10 @@ Public Class FrmCal_Dust
         ' Reference values must rise strictly from point 1 to point Total. For example, 0, 500,
         ' 1000 passes, but 500, 500 stops here. The check runs before anything is saved or written
         ' to the result.
-        Dust_Sub = CSng(LblStdDust(1).Text)
+        Dust_Std_Prev = CSng(LblStdDust(1).Text)
         For Point = 2 To Total
-            If Dust_Sub < Dust_Std_ug(Point) Then
-                Dust_Sub = Dust_Std_ug(Point)
+            If Dust_Std_Prev < Dust_Std_ug(Point) Then
+                Dust_Std_Prev = Dust_Std_ug(Point)
             Else
                 'カスタマイズ処理に追加
                 DispMessage_Error_MultiPoint_StdDust_Setting()
@@ -613,13 +613,13 @@ Public Class FrmCal_Dust
         Next
 
         For Point = 1 To Total - 1
-            ' Dust_Mul is an Integer, so the difference of the two averages is rounded to a whole
-            ' number before dividing.
-            Dust_Mul = Dust_Ave_ug(Point + 1) - Dust_Ave_ug(Point)
+            ' Dust_Ave_Diff is an Integer, so the difference of the two averages is rounded to a
+            ' whole number before dividing.
+            Dust_Ave_Diff = Dust_Ave_ug(Point + 1) - Dust_Ave_ug(Point)
 
             ' Equal averages at two neighbouring points would divide by zero. The segment is
             ' skipped, so its a, b and Dust keep the zeros set just above.
-            If Dust_Mul = 0 Then Continue For
+            If Dust_Ave_Diff = 0 Then Continue For
 
             'カスタマイズ処理に追加
             If Point = Total - 1 Then
@@ -631,8 +631,8 @@ Public Class FrmCal_Dust
                 DustCoefs(Point).Dust = Dust_Ave_ug(Point + 1)
             End If
             ' Slope of this segment in reference units per measured unit. With references 0 and
-            ' 500 and averages 20 and 270, Dust_Mul is 250 and a is 500 / 250 = 2.
-            DustCoefs(Point).a = (Dust_Std_ug(Point + 1) - Dust_Std_ug(Point)) / Dust_Mul
+            ' 500 and averages 20 and 270, Dust_Ave_Diff is 250 and a is 500 / 250 = 2.
+            DustCoefs(Point).a = (Dust_Std_ug(Point + 1) - Dust_Std_ug(Point)) / Dust_Ave_Diff
             ' The intercept makes the line pass through the lower point of the segment. For the
             ' example above, b = 0 - 2 * 20 = -40, so a reading of 270 maps to 2 * 270 - 40 = 500.
             DustCoefs(Point).b = Dust_Std_ug(Point) - DustCoefs(Point).a * Dust_Ave_ug(Point)
@@ -1164,10 +1164,10 @@ Public Class FrmCal_Dust
 
     Private Function MultiPoint_ManualSamplingProc(ByVal Index As Integer) As Boolean
         Dim Flag As Boolean
-        Dim Point As Integer
+        Dim cnt As Integer
         Dim rtn_Dust As EnumCOMM_RESPONSE
         Dim Dust As Integer
-        Dim ave As Single
+        Dim sum As Single
 
         Flag = True
 
@@ -1270,13 +1270,13 @@ Public Class FrmCal_Dust
                 Case Else
                     mySampleFinishFlag(Index) = True
                     LblPointNo(Index).BackColor = Color.LightGreen
-                    ave = 0.0!
-                    For Point = 1 To myMeasureCount
-                        ave = ave + myDust(Point)
+                    sum = 0.0!
+                    For cnt = 1 To myMeasureCount
+                        sum = sum + myDust(cnt)
                     Next
                     ' The point's value is the mean of the collected readings. For example, 20
                     ' readings summing to 4000 give 200.
-                    Dust_Ave_ug(Index) = ave / myMeasureCount
+                    Dust_Ave_ug(Index) = sum / myMeasureCount
                     TxtDust(Index).Text = Dust_Ave_ug(Index).ToString("0")
                     mySampleStatus = EnumSampleStatus.mcSAMPLE_FINISH
                     MyDispMessage(EnumMSGID.MSGID_FINISH_SAMPLE) 'サンプル終了

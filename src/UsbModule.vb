@@ -97,17 +97,17 @@ Module UsbModule
     End Function
 
     Public Function Usb_GetDeviceSerialNo(ByVal Index As Integer) As String
-        Dim MBuffer As String
+        Dim Stringbuffer As String
 
-        MBuffer = Space(16)
+        Stringbuffer = Space(16)
         ' &H40000001 asks by index for the serial number, which comes back in a 16-character
         ' buffer.
-        FT_Result = FTD2XX.FT_GetDeviceString(Index, MBuffer, &H40000001)
+        FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, &H40000001)
 
         If FT_Result = FTD2XX.FT_RESULT_t.FT_OK Then
             Dim iSize As Integer
             iSize = 0
-            Usb_GetDeviceSerialNo = GetString(MBuffer, iSize)
+            Usb_GetDeviceSerialNo = GetString(Stringbuffer, iSize)
         Else
             Usb_GetDeviceSerialNo = ""
         End If

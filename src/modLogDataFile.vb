@@ -2,13 +2,13 @@ Module modLogDataFile
     ' データファイル書き込み
     Sub Save_LogData(ByVal FileName As String, ByRef LogFileInfo As modUserType.LogFileInfo_t, ByRef LogData() As modUserType.MeasureData_t)
         Dim sw As System.IO.StreamWriter
-        Dim strChar As String
+        Dim SaveFileName As String
 
         Dim idx As Integer
 
         ' Only the bare name is written, so a reloaded log does not carry the folder it was saved
         ' from.
-        strChar = System.IO.Path.GetFileName(FileName)          ' ファイル名のみ抽出
+        SaveFileName = System.IO.Path.GetFileName(FileName)     ' ファイル名のみ抽出
 
 
         ' ログファイル書き込みオープン
@@ -18,7 +18,7 @@ Module modLogDataFile
         sw.WriteLine("PS_DSP")
 
         ' 保存ファイル名
-        sw.WriteLine("保存ファイル名," & strChar)
+        sw.WriteLine("保存ファイル名," & SaveFileName)
         ' 測定場所
         sw.WriteLine("測定場所," & LogFileInfo.MeasureLocation)
 
@@ -66,7 +66,7 @@ Module modLogDataFile
         Dim StrLine() As String
         Const Head As String = "PS_DSP"
         Dim j As Integer
-        Dim HeaderInfo As Integer       ' ヘッダー情報有り無し
+        Dim DataIndex As Integer        ' データの格納位置（データ数の行を読むまで -1）
         Dim dt As DateTime
 
         Dim dc As New System.Globalization.CultureInfo("ja-JP")
@@ -74,7 +74,7 @@ Module modLogDataFile
 
         Try
 
-            HeaderInfo = -1
+            DataIndex = -1
             ' データを読み込む
             LogInterval = 0
             ' Any read or parse failure below lands in the Catch, and fields already filled keep
@@ -124,7 +124,7 @@ Module modLogDataFile
                         ' stated count.
                         Case "データ数"
                             LogFileInfo.LogFileData.LogDataCount = CLng(StrLine(1))
-                            HeaderInfo = 0
+                            DataIndex = 0
                             ReDim MeasureData(0 To (LogFileInfo.LogFileData.LogDataCount - 1))
 
                         Case Else
@@ -133,21 +133,21 @@ Module modLogDataFile
                             If StrLine.Length = 3 Then
 
 
-                                MeasureData(HeaderInfo).MeasureDateTime = dt
+                                MeasureData(DataIndex).MeasureDateTime = dt
                                 ' A dust value with a decimal point is scaled by 1000, so 0.125 is
                                 ' stored as 125, while 125 stays 125.
                                 If InStr(StrLine(0), ".") > 0 Then
                                     Dim Dust As Single
                                     Dust = CSng(StrLine(0))
-                                    MeasureData(HeaderInfo).Dust = CInt(Dust * 1000)
+                                    MeasureData(DataIndex).Dust = CInt(Dust * 1000)
                                 Else
-                                    MeasureData(HeaderInfo).Dust = CInt(StrLine(0))
+                                    MeasureData(DataIndex).Dust = CInt(StrLine(0))
                                 End If
 
-                                MeasureData(HeaderInfo).Temp = CSng(StrLine(1))
-                                MeasureData(HeaderInfo).Humi = CSng(StrLine(2))
+                                MeasureData(DataIndex).Temp = CSng(StrLine(1))
+                                MeasureData(DataIndex).Humi = CSng(StrLine(2))
 
-                                HeaderInfo += 1
+                                DataIndex += 1
 
                                 ' Row times are rebuilt from the start time, so start 10:00:00
                                 ' with interval 5 gives 10:00:00, 10:00:05, 10:00:10.
