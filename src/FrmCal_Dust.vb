@@ -5,7 +5,6 @@ Public Class FrmCal_Dust
     Private Shared m_InitializingDefInstance As Boolean
 
     Private myFormLoadFlag As Boolean
-    Private myUsbDeviceCount As Integer
 
     Private Dust_EditEnable As Boolean
     Private myDust() As Single
@@ -18,7 +17,6 @@ Public Class FrmCal_Dust
     ''' Point arrays are indexed 1 to 6, and index 0 is never used.
     ''' </summary>
     Private mySampleFinishFlag(6) As Boolean
-    Private TotalSampleFinishFlag As Boolean
 
     Private myMeasureCount As Integer
     Private myMeasureCount_Limit As Integer
@@ -548,8 +546,7 @@ Public Class FrmCal_Dust
 
         ' Calculation is refused unless every active point has been sampled or had a value typed
         ' in.
-        TotalSampleFinishFlag = Check_TotalSampleFinish(Total)
-        If TotalSampleFinishFlag = False Then
+        If Check_TotalSampleFinish(Total) = False Then
             DispMessage_Error_NoSamplePoint()
 
             MyDispMessage(EnumMSGID.MSGID_NO_FINISH_POINT)
@@ -721,7 +718,7 @@ Public Class FrmCal_Dust
 #End Region
 
 #Region "粉塵測定"
-    Private Function Get_Dust(ByRef dust As Integer) As Integer
+    Private Function Get_Dust(ByRef dust As Integer) As EnumCOMM_RESPONSE
         Dim ret1 As EnumCOMM_RESPONSE
         Dim value As String
         Dim TimeOut As Integer
@@ -771,8 +768,7 @@ Public Class FrmCal_Dust
         Dim res As EnumCOMM_RESPONSE
 
         'USBデバイスの検索
-        myUsbDeviceCount = Usb_GetDeviceCount()
-        If myUsbDeviceCount = 0 Then
+        If Usb_GetDeviceCount() = 0 Then
             DispMessage_Error_UsbDeviceNone()
         Else
             'オープン
@@ -848,7 +844,6 @@ Public Class FrmCal_Dust
     Private Function Send_DustCoefs(ByVal type As Integer, ByVal coefs() As DustCoefs_t) As EnumCOMM_RESPONSE
         Dim rtn As EnumCOMM_RESPONSE
         Dim value As String
-        Dim int_value As Integer
         Dim TimeOut As Integer
 
         'データ設定コマンド送信
@@ -865,8 +860,7 @@ Public Class FrmCal_Dust
                     ' The second character of the device reply is its response code, so an EEPROM
                     ' error reported by the device comes back through this path. The character
                     ' must be a digit for the conversion to succeed.
-                    int_value = value.Substring(1, 1)
-                    rtn = CType(int_value, EnumCOMM_RESPONSE)
+                    rtn = CInt(value.Substring(1, 1))
                 End If
             End If
 
@@ -1182,8 +1176,7 @@ Public Class FrmCal_Dust
         TxtStdDust(Index).Focus()
 
         'USBデバイスの検索
-        myUsbDeviceCount = Usb_GetDeviceCount()
-        If myUsbDeviceCount = 0 Then
+        If Usb_GetDeviceCount() = 0 Then
             DispMessage_Error_UsbDeviceNone()
             Flag = False
         ElseIf Usb_DeviceOpen(UsbModule.enumUSB_OPENTYPE.USB_OPEN_DESCRIPTION, "COMM-01") <> 0 Then
@@ -1481,7 +1474,6 @@ Public Class FrmCal_Dust
 
 
     Private Function FileResult_DataSave(ByVal InitFileName As String) As Integer
-        Dim FD_Dlg As SaveFileDialog
         Dim FileName As String
         Dim FilePath As String
         Dim result As DialogResult
@@ -1489,30 +1481,28 @@ Public Class FrmCal_Dust
         Dim fileNo As Integer
         Dim cnt As Integer
 
-        FD_Dlg = DlgFileSave
-
         '[ファイルの種類]
-        FD_Dlg.AddExtension = True
+        DlgFileSave.AddExtension = True
 
         'ファイルの種類に表示される選択肢を指定する
         '「すべてのファイル」が選択されているときは、すべてのファイルが表示される
-        FD_Dlg.Filter = _
+        DlgFileSave.Filter = _
             "csvﾌｧｲﾙ(*.csv)|*.csv|" & _
             "ﾃｷｽﾄﾌｧｲﾙ(*.txt)|*.txt|" & _
             "全てのﾌｧｲﾙ(*.*)|*.*"
-        FD_Dlg.FilterIndex = 0
+        DlgFileSave.FilterIndex = 0
 
         '[ファイル名]が存在する場所の初期値にする
-        FD_Dlg.InitialDirectory = DataSaveFolder
+        DlgFileSave.InitialDirectory = DataSaveFolder
 
 
         'デフォルトでキャプションに表示するファイル名 
-        FD_Dlg.FileName = InitFileName
+        DlgFileSave.FileName = InitFileName
 
         'ダイアログボックスのキャプション 
-        FD_Dlg.Title = "保存先ファイルを指定して下さい"
+        DlgFileSave.Title = "保存先ファイルを指定して下さい"
 
-        result = FD_Dlg.ShowDialog()
+        result = DlgFileSave.ShowDialog()
         Select Case result
 
             Case DialogResult.OK

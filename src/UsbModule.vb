@@ -56,14 +56,14 @@ Module UsbModule
     ''' throw.
     ''' </summary>
     Private Function GetString(ByRef strBuffer As String, ByRef sz As Integer) As String
-        If sz <> CInt(0) Then
+        If sz <> 0 Then
             GetString = Left(strBuffer, sz)
         Else
             GetString = Left(strBuffer, (InStr(strBuffer, Chr(0)) - 1))
         End If
     End Function
 
-    Public Function Usb_GetDeviceCount() As FTD2XX.FT_RESULT_t
+    Public Function Usb_GetDeviceCount() As Integer
         Dim numDevices As Integer
 
         ' Int32.MinValue is the 0x80000000 bit pattern, the D2XX flag for returning the device
@@ -80,7 +80,6 @@ Module UsbModule
 
     Public Function Usb_GetDeviceDescription(ByVal Index As Integer) As String
         Dim Stringbuffer As String
-        Dim iSize As Integer
 
         Stringbuffer = Space(64)
         ' &H40000002 joins the D2XX list-by-index flag with the description string, which comes
@@ -88,8 +87,7 @@ Module UsbModule
         FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, &H40000002)
 
         If FT_Result = FTD2XX.FT_RESULT_t.FT_OK Then
-            iSize = 0
-            Usb_GetDeviceDescription = GetString(Stringbuffer, iSize)
+            Usb_GetDeviceDescription = GetString(Stringbuffer, 0)
         Else
             Usb_GetDeviceDescription = ""
         End If
@@ -105,9 +103,7 @@ Module UsbModule
         FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, &H40000001)
 
         If FT_Result = FTD2XX.FT_RESULT_t.FT_OK Then
-            Dim iSize As Integer
-            iSize = 0
-            Usb_GetDeviceSerialNo = GetString(Stringbuffer, iSize)
+            Usb_GetDeviceSerialNo = GetString(Stringbuffer, 0)
         Else
             Usb_GetDeviceSerialNo = ""
         End If

@@ -193,17 +193,11 @@ Module modRegistry
     End Sub
 
     Sub Reg_Load_DustType()
-        Dim RegName As String
-
-        RegName = "DustType"
-        SetData.DustType = CInt(GetSetting("PS_DSP", "SYSTEM", RegName, "0"))
+        SetData.DustType = CInt(GetSetting("PS_DSP", "SYSTEM", "DustType", "0"))
     End Sub
 
     Sub Reg_Save_DustType()
-        Dim RegName As String
-
-        RegName = "DustType"
-        SaveSetting("PS_DSP", "SYSTEM", RegName, SetData.DustType.ToString)
+        SaveSetting("PS_DSP", "SYSTEM", "DustType", SetData.DustType.ToString)
     End Sub
 
     Sub Reg_Init_DustSampleTime()
@@ -212,17 +206,11 @@ Module modRegistry
     End Sub
 
     Sub Reg_Load_DustSampleTime()
-        Dim RegName As String
-
-        RegName = "DustSampleTime"
-        SetData.Dust_SampleTime = CInt(GetSetting("PS_DSP", "SYSTEM", RegName, "10"))
+        SetData.Dust_SampleTime = CInt(GetSetting("PS_DSP", "SYSTEM", "DustSampleTime", "10"))
     End Sub
 
     Sub Reg_Save_DustSampleTime()
-        Dim RegName As String
-
-        RegName = "DustSampleTime"
-        SaveSetting("PS_DSP", "SYSTEM", RegName, SetData.Dust_SampleTime.ToString)
+        SaveSetting("PS_DSP", "SYSTEM", "DustSampleTime", SetData.Dust_SampleTime.ToString)
     End Sub
 
 End Module

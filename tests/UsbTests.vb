@@ -19,7 +19,7 @@ Public Class UsbTests
     Public Sub UsbModuleFindsOpensAndConfiguresTheSensor()
         Dim serial As String
 
-        Assert.Equal(1, CInt(Usb_GetDeviceCount()))
+        Assert.Equal(1, Usb_GetDeviceCount())
         Assert.Equal("COMM-01", Usb_GetDeviceDescription(0))
         serial = Usb_GetDeviceSerialNo(0)
         Assert.NotEqual("", serial)
