@@ -66,9 +66,8 @@ Module UsbModule
     Public Function Usb_GetDeviceCount() As Integer
         Dim numDevices As Integer
 
-        ' Int32.MinValue is the 0x80000000 bit pattern, the D2XX flag for returning the device
-        ' count only. On failure the result is 0.
-        FT_Result = FTD2XX.FT_GetNumberOfDevices(numDevices, Chr(0), System.Int32.MinValue)
+        ' On failure the result is 0.
+        FT_Result = FTD2XX.FT_GetNumberOfDevices(numDevices, Chr(0), FTD2XX.FT_LIST_NUMBER_ONLY)
 
         If FT_Result = FTD2XX.FT_RESULT_t.FT_OK Then
             Usb_GetDeviceCount = numDevices
@@ -82,9 +81,8 @@ Module UsbModule
         Dim Stringbuffer As String
 
         Stringbuffer = Space(64)
-        ' &H40000002 joins the D2XX list-by-index flag with the description string, which comes
-        ' back nul-terminated in a 64-character buffer.
-        FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, &H40000002)
+        ' The description comes back nul-terminated in a 64-character buffer.
+        FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, FTD2XX.FT_LIST_BY_INDEX Or FTD2XX.FT_OPEN_BY_DESCRIPTION)
 
         If FT_Result = FTD2XX.FT_RESULT_t.FT_OK Then
             Usb_GetDeviceDescription = GetString(Stringbuffer, 0)
@@ -98,9 +96,8 @@ Module UsbModule
         Dim Stringbuffer As String
 
         Stringbuffer = Space(16)
-        ' &H40000001 asks by index for the serial number, which comes back in a 16-character
-        ' buffer.
-        FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, &H40000001)
+        ' The serial number comes back in a 16-character buffer.
+        FT_Result = FTD2XX.FT_GetDeviceString(Index, Stringbuffer, FTD2XX.FT_LIST_BY_INDEX Or FTD2XX.FT_OPEN_BY_SERIAL_NUMBER)
 
         If FT_Result = FTD2XX.FT_RESULT_t.FT_OK Then
             Usb_GetDeviceSerialNo = GetString(Stringbuffer, 0)

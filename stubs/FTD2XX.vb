@@ -15,8 +15,8 @@ Module FTD2XX
         FT_INVALID_PARAMETER = 6
     End Enum
 
-    Const FT_LIST_NUMBER_ONLY As Integer = &H80000000
-    Const FT_LIST_BY_INDEX As Integer = &H40000000
+    Public Const FT_LIST_NUMBER_ONLY As Integer = &H80000000
+    Public Const FT_LIST_BY_INDEX As Integer = &H40000000
     Public Const FT_OPEN_BY_SERIAL_NUMBER As Integer = 1
     Public Const FT_OPEN_BY_DESCRIPTION As Integer = 2
     Public Const FT_PURGE_RX As Integer = 1
