@@ -577,7 +577,6 @@ Public Class FrmCal_Dust
             If Dust_Std_Prev < Dust_Std_ug(Point) Then
                 Dust_Std_Prev = Dust_Std_ug(Point)
             Else
-                'カスタマイズ処理に追加
                 DispMessage_Error_MultiPoint_StdDust_Setting()
                 Exit Sub
             End If
@@ -618,7 +617,6 @@ Public Class FrmCal_Dust
             ' skipped, so its a, b and Dust keep the zeros set just above.
             If Dust_Ave_Diff = 0 Then Continue For
 
-            'カスタマイズ処理に追加
             If Point = Total - 1 Then
                 ' The last segment's boundary is fixed at 1000 rather than taken from the measured
                 ' average.
