@@ -40,7 +40,7 @@ Friend Module TestProgram
         AddHandler closer.Tick, AddressOf CloseDialogs
         closer.Start()
         Try
-            Module1.Main()
+            modMain.Main()
         Finally
             closer.Dispose()
         End Try

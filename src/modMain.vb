@@ -1,4 +1,4 @@
-Module Module1
+Module modMain
     Public TimerIntervalCount As Short
     Public TimerTimeoutCount As Short
     Public CommTimeoutCount As Short
